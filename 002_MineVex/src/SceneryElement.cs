@@ -146,7 +146,7 @@ namespace MineVex {
 
             // The layer written is the export position, not the parsed Layer.
             writer.WriteLine("Layer=" + index);
-            if (this.parent == PARENT.SCENERY || this.packageRef == null) {
+            if (this.parent == PARENT.SCENERYCFG || this.packageRef == null) {
                 writer.WriteLine("Active=" + (Active ? "TRUE" : "FALSE"));
             }
             // Add-on XML entries are only active when the owning package is active too.

@@ -88,6 +88,7 @@ Public Class ClassMain
             DevicesToUseServo.Clear()
             DevicesToUseLED64.Clear()
             DevicesToUseServoAdvanced8.Clear()
+            DeviceList.Clear()
 
             ' After this, every ID and serial array has one slot holding 0 and is never empty.
             ' With no cards of a type, an IO_unique_id of 0 still matches index 0 in the lookups
@@ -977,7 +978,7 @@ Public Class ClassMain
                 ' Exit For leaves only this loop, so the 0/16/16 loop below still runs. If the ID
                 ' is also found there, that value replaces this one.
                 If IO_unique_id = Declarations.plugin_Unique_ID888(f) Then
-                    LineState = PH888(f).Item(IO_Switch)
+                    LineState = PH888(f).GetInputState(IO_Switch)
                     Exit For
                 End If
             Next
@@ -985,7 +986,7 @@ Public Class ClassMain
             '1616 output and Unique ID comparison
             For f As Integer = 0 To Declarations.plugin_Unique_ID1616.Length - 1
                 If IO_unique_id = Declarations.plugin_Unique_ID1616(f) Then
-                    LineState = PH1616(f).Item(IO_Switch)
+                    LineState = PH1616(f).GetInputState(IO_Switch)
                     Exit For
                 End If
             Next

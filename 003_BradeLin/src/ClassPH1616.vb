@@ -856,9 +856,9 @@ Public Class ClassPH1616
             If e.State Then
                 ' Channel is 0 to 15 here, and it is sent as a UShort together with the host ID
                 ' for UniqueID_Enum.
-                IO_Process_Switch_STDCALL(plugin_Unique_ID888(UniqueID_Enum), Convert.ToUInt16(inputoutputdevice.Channel), 1)
+                IO_Process_Switch_STDCALL(plugin_Unique_ID1616(UniqueID_Enum), Convert.ToUInt16(inputoutputdevice.Channel), 1)
             Else
-                IO_Process_Switch_STDCALL(plugin_Unique_ID888(UniqueID_Enum), Convert.ToUInt16(inputoutputdevice.Channel), 0)
+                IO_Process_Switch_STDCALL(plugin_Unique_ID1616(UniqueID_Enum), Convert.ToUInt16(inputoutputdevice.Channel), 0)
             End If
         Catch ex As Exception
             Logger.Log("Error reading " & CurDevice & "  DigitalInput: " & ex.Message, False)
