@@ -5,6 +5,7 @@
 '''   7seg ID OUTPUT VALUE | loop
 ''' and, for what a person does at the boards (the Phidget22 stand-in's panel):
 '''   flip SERIAL CHANNEL 0|1 | move SERIAL CHANNEL RATIO | unplug SERIAL
+''' and read SERIAL output|servo INDEX for what an output of a board holds now.
 ''' </summary>
 Module Program
     Sub Main()
@@ -36,6 +37,9 @@ Module Program
             Case "flip" : Panel.Flip(words(1), words(2), words(3) = "1")
             Case "move" : Panel.Move(words(1), words(2), Double.Parse(words(3), Globalization.CultureInfo.InvariantCulture))
             Case "unplug" : Panel.Unplug(words(1))
+            Case "read"
+                If words(2) = "servo" Then Return CType(Panel.Channel(words(1), GetType(RCServo), words(3)), RCServo).TargetPosition
+                Return CType(Panel.Channel(words(1), GetType(DigitalOutput), words(3)), DigitalOutput).DutyCycle
             Case Else : Return "unknown command"
         End Select
         Return "done"
