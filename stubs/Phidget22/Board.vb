@@ -114,7 +114,7 @@ Friend Class Board
                         Case "version" : plugged.Version = CInt(pair(1))
                         Case "hub"
                             plugged.HubPort = CInt(pair(1))
-                            plugged.Hub = New Board(DeviceID.HUB0000, plugged.Serial) With {.Remote = plugged.Remote}
+                            plugged.Hub = New Board(DeviceID.HUB0000, plugged.Serial)
                     End Select
                 Next
                 s_boards.Add(plugged)

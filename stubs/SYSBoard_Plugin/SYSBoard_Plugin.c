@@ -8,14 +8,6 @@
 #include <stdio.h>
 #include <stdlib.h>
 
-#define MAX_BOARDS 256
-
-struct board {
-    char name[64], type[32], desc[64];
-    uint16_t switches, outputs, analogues, servos, segments;
-};
-
-static struct board boards[MAX_BOARDS + 1];
 static uint16_t board_count;
 
 static void record(const char *format, ...)
@@ -47,22 +39,10 @@ uint16_t IO_Initialize_STDCALL(const char *id, const char *type, const char *des
     uint16_t output_end, uint16_t analogue_start, uint16_t analogue_end, uint16_t servo_start,
     uint16_t servo_end)
 {
-    struct board *b;
-    if (board_count == MAX_BOARDS)
-        return 0;
-    b = &boards[++board_count];
-    snprintf(b->name, sizeof b->name, "%s", id ? id : "");
-    snprintf(b->type, sizeof b->type, "%s", type ? type : "");
-    snprintf(b->desc, sizeof b->desc, "%s", desc ? desc : "");
-    b->switches = switch_count;
-    b->outputs = output_count;
-    b->analogues = analogue_count;
-    b->servos = servo_count;
-    b->segments = seg_count;
     record("init id=%u name=%s type=%s desc=%s switches=%u outputs=%u analogues=%u servos=%u "
         "7seg=%u switch=%u-%u output=%u-%u analogue=%u-%u servo=%u-%u",
-        board_count, b->name, b->type, b->desc, switch_count, output_count, analogue_count,
-        servo_count, seg_count, switch_start, switch_end, output_start, output_end,
+        ++board_count, id ? id : "", type ? type : "", desc ? desc : "", switch_count,
+        output_count, analogue_count, servo_count, seg_count, switch_start, switch_end, output_start, output_end,
         analogue_start, analogue_end, servo_start, servo_end);
     return board_count;
 }
