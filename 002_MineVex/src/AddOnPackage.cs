@@ -62,10 +62,10 @@ namespace MineVex {
                 }
             }
             if (line.ToLower().StartsWith("Title".ToLower())) {
-                Title = line.Split('=')[1].Trim();
+                Title = line.Split(new[] { '=' }, 2)[1].Trim();
             }
             if (line.ToLower().StartsWith("Type".ToLower())) {
-                Type = line.Split('=')[1].Trim();
+                Type = line.Split(new[] { '=' }, 2)[1].Trim();
             }
             return true;
 

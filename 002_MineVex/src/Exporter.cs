@@ -123,9 +123,8 @@ namespace MineVex
             {
                 try
                 {
-                    // ReadSceneryCfgs catches its own exceptions, so a failure part-way leaves the
-                    // entries collected up to that point and the export still goes ahead with
-                    // them.
+                    // A failure while reading throws out of ReadSceneryCfgs, so no file is written
+                    // and -1 is returned.
                     ReadSceneryCfgs(true);
                     // Uses SceneryElement's own comparison; the Layer values read from the files
                     // matter here only as far as that comparison uses them.
@@ -149,8 +148,8 @@ namespace MineVex
                 {
                 }
             }
-            // Also reached when writing fails, in which case the file may already be partly
-            // written.
+            // Also reached when reading fails, or when writing fails, in which case the file may
+            // already be partly written.
             return -1;
         }
 
@@ -179,7 +178,7 @@ namespace MineVex
                     + Path.DirectorySeparatorChar
                     + "Lockheed Martin" + Path.DirectorySeparatorChar + Prepar3DVersion + Path.DirectorySeparatorChar + "scenery.cfg";
                 // GetEncoding falls back to the default encoding for a missing file, but the
-                // reader below then throws, so a missing scenery.cfg leaves both lists empty.
+                // reader below then throws, so a missing scenery.cfg fails the export.
                 sceneryCfg = new AddOnConfig(fullname, GetEncoding(fullname));
 
                 // open all [xxxx] sections.
@@ -436,8 +435,8 @@ namespace MineVex
                             XmlSerializer s = new XmlSerializer(typeof(AddOnXml));
                             using (StreamReader sr = new StreamReader(fullname))
                             {
-                                // A file that fails to deserialize throws out of this method, so
-                                // the remaining packages and config files are not read.
+                                // A file that fails to deserialize throws out of this method and
+                                // fails the export.
                                 p.addonXml = (AddOnXml)s.Deserialize(sr);
                                 p.addonXml.package = p;
                                 p.addonXml.path = fullname;
@@ -477,8 +476,8 @@ namespace MineVex
                                         // A component without a layer goes one above the highest
                                         // layer so far, so numbering follows processing order:
                                         // with maxLayer at 120 the next two get 121 and 122. A
-                                        // layer that is not an integer throws and ends the
-                                        // reading.
+                                        // layer that is not an integer throws and fails the
+                                        // export.
                                         if (co.Layer == null)
                                         {
                                             ele.Layer = maxLayer + 1;
@@ -546,6 +545,7 @@ namespace MineVex
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
@@ -578,7 +578,7 @@ namespace MineVex
             if (bom[0] == 0xef && bom[1] == 0xbb && bom[2] == 0xbf) return Encoding.UTF8;
             if (bom[0] == 0xff && bom[1] == 0xfe) return Encoding.Unicode; //UTF-16LE
             if (bom[0] == 0xfe && bom[1] == 0xff) return Encoding.BigEndianUnicode; //UTF-16BE
-            if (bom[0] == 0 && bom[1] == 0 && bom[2] == 0xfe && bom[3] == 0xff) return Encoding.UTF32;
+            if (bom[0] == 0 && bom[1] == 0 && bom[2] == 0xfe && bom[3] == 0xff) return new UTF32Encoding(true, true); //UTF-32BE
             return Encoding.Default;
         }
     }

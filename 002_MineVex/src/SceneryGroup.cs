@@ -15,12 +15,11 @@ namespace MineVex {
         public bool disabled;
 
         public int CompareTo(SceneryGroup other) {
-            // Sorted by description; when either is null the result is -1 each time, so the order
-            // is not consistent.
+            // Sorted by description; a group without one sorts before those that have one.
             if (description != null && other.description != null) {
                 return description.CompareTo(other.description);
             } else {
-                return -1;
+                return String.Compare(description, other.description);
             }
         }
 

@@ -83,6 +83,22 @@ namespace MineVex.Tests
         }
 
         [Fact]
+        public void Export_FailsAndWritesNothing_WhenADescriptorCannotBeRead()
+        {
+            string sim = Path.Combine(work, "sim"), mesh = Path.Combine(work, "Mesh");
+            Directory.CreateDirectory(sim);
+            File.Copy(Path.Combine(Bin, "Prepar3d.exe"), Path.Combine(sim, "Prepar3d.exe"));
+            Write(Path.Combine(Common, "Prepar3D V4", "scenery.cfg"), "[Area.001]", "Title=Default Terrain", "Local=Scenery/World", "Layer=1");
+            Write(Path.Combine(work, "config", "Lockheed Martin", "Prepar3D V4", "add-ons.cfg"), "[Package.0]", "Path=" + mesh, "Active=TRUE");
+            Write(Path.Combine(mesh, "add-on.xml"), AddOnXml("Mesh", "<AddOn.Component>\n<Category>Scenery</Category>\n<Path>" + mesh));
+
+            Run(sim, "merged.cfg", out int exitCode);
+
+            Assert.NotEqual(0, exitCode);
+            Assert.False(File.Exists(Path.Combine(sim, "merged.cfg")));
+        }
+
+        [Fact]
         public void Run_OutsideASimulatorFolder_PrintsItsMessage()
         {
             Directory.CreateDirectory(work);
