@@ -89,6 +89,7 @@ Public Class ClassMain
             DevicesToUseLED64.Clear()
             DevicesToUseServoAdvanced8.Clear()
             DeviceList.Clear()
+            IniSectionList.Clear()
 
             ' After this, every ID and serial array has one slot holding 0 and is never empty.
             ' With no cards of a type, an IO_unique_id of 0 still matches index 0 in the lookups
@@ -482,9 +483,11 @@ Public Class ClassMain
 
             ' When detection is on, the lists were just cleared, so this depends on DeviceList.
             ' When it is off, it depends on what the Load...FromIni calls read.
-            If DeviceList.Count > 0 Or DevicesToUse888.Count > 0 Or DevicesToUse1616.Count > 0 Or DevicesToUseServo.Count > 0 Or DevicesToUseLED64.Count > 0 Or DevicesToUseServoAdvanced8.Count > 0 Then
+            If DeviceList.Count > 0 Or DevicesToUse888.Count > 0 Or DevicesToUse1616.Count > 0 Or DevicesToUse004.Count > 0 Or DevicesToUseServo.Count > 0 Or DevicesToUseLED64.Count > 0 Or DevicesToUseServoAdvanced8.Count > 0 Then
                 'For Each device found using the attach event above, make sure we add it to the .cfg file.
-                For Each device In DeviceList
+                ' A copy is walked, because channels that attach while a dialog is shown are added to
+                ' DeviceList; they are not offered this run.
+                For Each device In DeviceList.ToArray()
 
                     ' Each device entry is tested against every enabled card type in turn. A
                     ' device whose ID matches none of them is ignored.
@@ -897,8 +900,8 @@ Public Class ClassMain
     End Function
 
     ''' <summary>
-    ''' Returns 1 whenever the ID matches, even if setting the servo threw and was only logged.
-    ''' Returns -1 when no servo ID matches.
+    ''' Returns 1 when the ID matches, 0 when setting the servo threw (the error is logged), and -1
+    ''' when no servo ID matches.
     ''' </summary>
     Public Shared Function SYSBoardController_Servo_Output(IO_unique_id As UShort, IO_Output As UShort, IO_Value As Integer, IO_Acceleration As Integer) As Short
 
@@ -915,6 +918,7 @@ Public Class ClassMain
                 Catch ex As Exception
                     Dim msg As String = ex.Message
                     Logger.Log("Error setting servo position " & msg)
+                    Return 0
                 End Try
                 Return 1
             End If
@@ -929,6 +933,7 @@ Public Class ClassMain
                 Catch ex As Exception
                     Dim msg As String = ex.Message
                     Logger.Log("Error setting servo position " & msg)
+                    Return 0
                 End Try
                 Return 1
             End If

@@ -62,8 +62,6 @@ Public Class ClassPH004
             Output2 = New Phidget22.DigitalOutput
             Output3 = New Phidget22.DigitalOutput
 
-            ' Handlers must be added before Open, because the attach handler counts output_ct,
-            ' which goes to the host right after StartPlugin.
             AddHandler Output0.Attach, AddressOf DigitalOutput_Attach
             AddHandler Output1.Attach, AddressOf DigitalOutput_Attach
             AddHandler Output2.Attach, AddressOf DigitalOutput_Attach
@@ -79,7 +77,7 @@ Public Class ClassPH004
             AddHandler Output2.Error, AddressOf Digitaloutput_Error
             AddHandler Output3.Error, AddressOf Digitaloutput_Error
 
-            ' output_ct must start at 0 because attach events add to it. The other counts stay 0,
+            ' output_ct must start at 0 because StartPlugin adds to it. The other counts stay 0,
             ' so the host sees this board as outputs only.
             sw_ct = 0
             output_ct = 0
@@ -119,7 +117,7 @@ Public Class ClassPH004
 
                     ' Argument eight is the seven-segment count, always 0. The switch range is
                     ' sent as 1 to sw_ct, while the output, analogue and servo ranges start at 0.
-                    ' Channels that attach after this call are not reported.
+                    ' Channels that open after this call are not reported.
                     UniqueID_Holder = IO_Initialize_STDCALL(DeviceName, "PH004", CStr(DeviceSerNum), sw_ct, output_ct, analog_ct, servo_ct,
                                                             0, 1, sw_ct, 0, output_end, 0, analog_end, 0, servo_end)
                     Logger.Log("PhidgetsIO device: " + DeviceName + " init successful!", True)
@@ -162,6 +160,7 @@ Public Class ClassPH004
                 Output0.IsRemote = ThisIsRemote
                 Output0.Open(500)
                 devCount += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
 
                 ' Timeout means no matching channel attached within 500 ms, and it is logged as
@@ -181,6 +180,7 @@ Public Class ClassPH004
                 Output1.IsRemote = ThisIsRemote
                 Output1.Open(500)
                 devCount += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
                     Logger.Log("Error opening " & tmpString & " device not found", True)
@@ -197,6 +197,7 @@ Public Class ClassPH004
                 Output2.IsRemote = ThisIsRemote
                 Output2.Open(500)
                 devCount += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
                     Logger.Log("Error opening " & tmpString & " device not found", True)
@@ -213,6 +214,7 @@ Public Class ClassPH004
                 Output3.IsRemote = ThisIsRemote
                 Output3.Open(500)
                 devCount += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
                     Logger.Log("Error opening " & tmpString & " device not found", True)
@@ -227,7 +229,7 @@ Public Class ClassPH004
             Logger.Log("Number of devices attached on  " + CurDevice + ": " + devCount.ToString(), True)
 
             lineNo = 39
-            ' devCount counts successful Open calls; output_ct counts attach events.
+            ' devCount counts successful Open calls, and output_ct those of the outputs.
             If devCount > 0 Then
                 lineNo = 40
                 StartPlugin = True
@@ -261,7 +263,6 @@ Public Class ClassPH004
             Dim attached As DigitalOutput = DirectCast(sender, DigitalOutput)
             Logger.Log(CurDevice + "   Digital Output Attached Device ID: " + attached.DeviceID.ToString(), True)
 
-            output_ct += Convert.ToUInt16(1)
             If This_PH004_SerialNum = -1 Then This_PH004_SerialNum = attached.DeviceSerialNumber
 
         Catch ex As PhidgetException
@@ -309,12 +310,12 @@ Public Class ClassPH004
     End Sub
 
     ''' <summary>
-    ''' Closes only channels attached at the time of the call.
+    ''' Closes every channel that is open, also one whose board has since detached.
     ''' </summary>
     Public Sub CloseDevices()
-        If Output0.Attached Then Output0.Close()
-        If Output1.Attached Then Output1.Close()
-        If Output2.Attached Then Output2.Close()
-        If Output3.Attached Then Output3.Close()
+        If Output0.IsOpen Then Output0.Close()
+        If Output1.IsOpen Then Output1.Close()
+        If Output2.IsOpen Then Output2.Close()
+        If Output3.IsOpen Then Output3.Close()
     End Sub
 End Class

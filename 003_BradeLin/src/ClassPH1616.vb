@@ -17,8 +17,8 @@ Public Class ClassPH1616
     'Variables
     Private sw_ct As UShort
     ''' <summary>
-    ''' output_ct and sw_ct are raised by the attach handlers while StartPlugin opens channels. They
-    ''' hold meaningful values only after StartPlugin returns.
+    ''' output_ct and sw_ct are raised by StartPlugin as it opens channels. They hold meaningful
+    ''' values only after StartPlugin returns.
     ''' </summary>
     Private output_ct As UShort
     Private analog_ct As UShort
@@ -218,8 +218,8 @@ Public Class ClassPH1616
             AddHandler Output14.Error, AddressOf Digitaloutput_Error
             AddHandler Output15.Error, AddressOf Digitaloutput_Error
 
-            ' The counts are reset after the handlers are in place and before StartPlugin. Moving
-            ' this below StartPlugin would wipe the attach counts that registration depends on.
+            ' The counts are reset before StartPlugin. Moving this below StartPlugin would wipe the
+            ' counts that registration depends on.
             sw_ct = 0
             output_ct = 0
             analog_ct = 0
@@ -249,10 +249,15 @@ Public Class ClassPH1616
                     Else
                         servo_end = servo_ct - 1
                     End If
-                    ' Example: with all 32 channels attached, this passes sw_ct 16, output_ct 16
+                    If sw_ct = 0 Then
+                        sw_end = 0
+                    Else
+                        sw_end = sw_ct - 1
+                    End If
+                    ' Example: with all 32 channels opened, this passes sw_ct 16, output_ct 16
                     ' and output_end 15. Analog and servo stay at count 0 and end 0. The switch
-                    ' range is passed as 1 to sw_ct.
-                    UniqueID_Holder = IO_Initialize_STDCALL(DeviceName, "PH1616", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 1, sw_ct, 0, output_end, 0, analog_end, 0, servo_end)
+                    ' range is passed as 0 to sw_end, the channel numbers that the events report.
+                    UniqueID_Holder = IO_Initialize_STDCALL(DeviceName, "PH1616", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 0, sw_end, 0, output_end, 0, analog_end, 0, servo_end)
                     Logger.Log("PhidgetsIO device: " & DeviceName & " init successful!", True)
                     IO_Log_STDCALL(0, "PhidgetsIO INIT SUCCESSFUL")
                     SetDeviceParams()
@@ -311,6 +316,7 @@ Public Class ClassPH1616
                 ' on timeout, so dev_ct is not raised for that channel.
                 Input0.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 ' A timeout means no matching channel attached in time, and it is logged as "not
                 ' found". Other Phidget error codes are logged with their message.
@@ -328,6 +334,7 @@ Public Class ClassPH1616
                 Input1.IsRemote = ThisIsRemote
                 Input1.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -343,6 +350,7 @@ Public Class ClassPH1616
                 Input2.IsRemote = ThisIsRemote
                 Input2.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -358,6 +366,7 @@ Public Class ClassPH1616
                 Input3.IsRemote = ThisIsRemote
                 Input3.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -373,6 +382,7 @@ Public Class ClassPH1616
                 Input4.IsRemote = ThisIsRemote
                 Input4.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -388,6 +398,7 @@ Public Class ClassPH1616
                 Input5.IsRemote = ThisIsRemote
                 Input5.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -403,6 +414,7 @@ Public Class ClassPH1616
                 Input6.IsRemote = ThisIsRemote
                 Input6.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -418,6 +430,7 @@ Public Class ClassPH1616
                 Input7.IsRemote = ThisIsRemote
                 Input7.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -433,6 +446,7 @@ Public Class ClassPH1616
                 Input8.IsRemote = ThisIsRemote
                 Input8.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -448,6 +462,7 @@ Public Class ClassPH1616
                 Input9.IsRemote = ThisIsRemote
                 Input9.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -463,6 +478,7 @@ Public Class ClassPH1616
                 Input10.IsRemote = ThisIsRemote
                 Input10.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -478,6 +494,7 @@ Public Class ClassPH1616
                 Input11.IsRemote = ThisIsRemote
                 Input11.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -493,6 +510,7 @@ Public Class ClassPH1616
                 Input12.IsRemote = ThisIsRemote
                 Input12.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -508,6 +526,7 @@ Public Class ClassPH1616
                 Input13.IsRemote = ThisIsRemote
                 Input13.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -523,6 +542,7 @@ Public Class ClassPH1616
                 Input14.IsRemote = ThisIsRemote
                 Input14.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -538,6 +558,7 @@ Public Class ClassPH1616
                 Input15.IsRemote = ThisIsRemote
                 Input15.Open(500)
                 dev_ct += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -557,6 +578,7 @@ Public Class ClassPH1616
                 Output0.IsRemote = ThisIsRemote
                 Output0.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -572,6 +594,7 @@ Public Class ClassPH1616
                 Output1.IsRemote = ThisIsRemote
                 Output1.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -587,6 +610,7 @@ Public Class ClassPH1616
                 Output2.IsRemote = ThisIsRemote
                 Output2.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -602,6 +626,7 @@ Public Class ClassPH1616
                 Output3.IsRemote = ThisIsRemote
                 Output3.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -617,6 +642,7 @@ Public Class ClassPH1616
                 Output4.IsRemote = ThisIsRemote
                 Output4.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -632,6 +658,7 @@ Public Class ClassPH1616
                 Output5.IsRemote = ThisIsRemote
                 Output5.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -647,6 +674,7 @@ Public Class ClassPH1616
                 Output6.IsRemote = ThisIsRemote
                 Output6.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -662,6 +690,7 @@ Public Class ClassPH1616
                 Output7.IsRemote = ThisIsRemote
                 Output7.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -677,6 +706,7 @@ Public Class ClassPH1616
                 Output8.IsRemote = ThisIsRemote
                 Output8.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -692,6 +722,7 @@ Public Class ClassPH1616
                 Output9.IsRemote = ThisIsRemote
                 Output9.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -707,6 +738,7 @@ Public Class ClassPH1616
                 Output10.IsRemote = ThisIsRemote
                 Output10.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -722,6 +754,7 @@ Public Class ClassPH1616
                 Output11.IsRemote = ThisIsRemote
                 Output11.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -737,6 +770,7 @@ Public Class ClassPH1616
                 Output12.IsRemote = ThisIsRemote
                 Output12.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -752,6 +786,7 @@ Public Class ClassPH1616
                 Output13.IsRemote = ThisIsRemote
                 Output13.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -767,6 +802,7 @@ Public Class ClassPH1616
                 Output14.IsRemote = ThisIsRemote
                 Output14.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -782,6 +818,7 @@ Public Class ClassPH1616
                 Output15.IsRemote = ThisIsRemote
                 Output15.Open(500)
                 dev_ct += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & ComponentName & " device not found", True)
@@ -823,9 +860,6 @@ Public Class ClassPH1616
             attachedDigitalInput = CType(sender, DigitalInput)
 
             Logger.Log(CurDevice & "  DigitalInput Attached! Device ID: " & attachedDigitalInput.DeviceID.ToString(), True)
-            ' A channel that detaches and attaches again runs this again and adds another count.
-            ' Only the value at registration time reaches the host.
-            sw_ct += Convert.ToUInt16(1)
             ' The serial is captured once, from whichever channel attaches first. Input and output
             ' handlers share this field.
             If This_PH1616_SerialNum = -1 Then
@@ -836,7 +870,7 @@ Public Class ClassPH1616
         End Try
     End Sub
     ''' <summary>
-    ''' Only logs. The attach counts are not lowered, and the host is not told.
+    ''' Only logs. The counts are not lowered, and the host is not told.
     ''' </summary>
     Private Sub DigitalInput_Detach(sender As Object, e As DetachEventArgs)
         Logger.Log(CurDevice & "  DigitalInput Detached...", True)
@@ -870,9 +904,6 @@ Public Class ClassPH1616
         Try
             attachedDigitalOutput = CType(sender, DigitalOutput)
             Logger.Log(CurDevice & "   Digital Output Attached Device ID: " & attachedDigitalOutput.DeviceID.ToString(), True)
-            ' Raised for every output attach event, including re-attaches after a detach. Only the
-            ' value at registration is passed to the host.
-            output_ct += Convert.ToUInt16(1)
             If This_PH1616_SerialNum = -1 Then
                 This_PH1616_SerialNum = attachedDigitalOutput.DeviceSerialNumber
             End If
@@ -1020,106 +1051,106 @@ Public Class ClassPH1616
         End Get
     End Property
     ''' <summary>
-    ''' Closes inputs first, then outputs. Channels that are not attached at this moment are left as
-    ''' they are. There is no Try, so a Close that throws stops the sequence, and the channels after
+    ''' Closes inputs first, then outputs, each channel that is open, also one whose board has since
+    ''' detached. There is no Try, so a Close that throws stops the sequence, and the channels after
     ''' it are not closed.
     ''' </summary>
     Public Sub CloseDevices()
-        ' The Attached check skips channels that never attached or have since detached.
-        If Input0.Attached Then
+        ' The IsOpen check skips channels that never opened.
+        If Input0.IsOpen Then
             Input0.Close()
         End If
-        If Input1.Attached Then
+        If Input1.IsOpen Then
             Input1.Close()
         End If
-        If Input2.Attached Then
+        If Input2.IsOpen Then
             Input2.Close()
         End If
-        If Input3.Attached Then
+        If Input3.IsOpen Then
             Input3.Close()
         End If
-        If Input4.Attached Then
+        If Input4.IsOpen Then
             Input4.Close()
         End If
-        If Input5.Attached Then
+        If Input5.IsOpen Then
             Input5.Close()
         End If
-        If Input6.Attached Then
+        If Input6.IsOpen Then
             Input6.Close()
         End If
-        If Input7.Attached Then
+        If Input7.IsOpen Then
             Input7.Close()
         End If
-        If Input8.Attached Then
+        If Input8.IsOpen Then
             Input8.Close()
         End If
-        If Input9.Attached Then
+        If Input9.IsOpen Then
             Input9.Close()
         End If
-        If Input10.Attached Then
+        If Input10.IsOpen Then
             Input10.Close()
         End If
-        If Input11.Attached Then
+        If Input11.IsOpen Then
             Input11.Close()
         End If
-        If Input12.Attached Then
+        If Input12.IsOpen Then
             Input12.Close()
         End If
-        If Input13.Attached Then
+        If Input13.IsOpen Then
             Input13.Close()
         End If
-        If Input14.Attached Then
+        If Input14.IsOpen Then
             Input14.Close()
         End If
-        If Input15.Attached Then
+        If Input15.IsOpen Then
             Input15.Close()
         End If
-        If Output0.Attached Then
+        If Output0.IsOpen Then
             Output0.Close()
         End If
-        If Output1.Attached Then
+        If Output1.IsOpen Then
             Output1.Close()
         End If
-        If Output2.Attached Then
+        If Output2.IsOpen Then
             Output2.Close()
         End If
-        If Output3.Attached Then
+        If Output3.IsOpen Then
             Output3.Close()
         End If
-        If Output4.Attached Then
+        If Output4.IsOpen Then
             Output4.Close()
         End If
-        If Output5.Attached Then
+        If Output5.IsOpen Then
             Output5.Close()
         End If
-        If Output6.Attached Then
+        If Output6.IsOpen Then
             Output6.Close()
         End If
-        If Output7.Attached Then
+        If Output7.IsOpen Then
             Output7.Close()
         End If
-        If Output8.Attached Then
+        If Output8.IsOpen Then
             Output8.Close()
         End If
-        If Output9.Attached Then
+        If Output9.IsOpen Then
             Output9.Close()
         End If
-        If Output10.Attached Then
+        If Output10.IsOpen Then
             Output10.Close()
         End If
-        If Output11.Attached Then
+        If Output11.IsOpen Then
             Output11.Close()
         End If
-        If Output12.Attached Then
+        If Output12.IsOpen Then
             Output12.Close()
         End If
-        If Output13.Attached Then
+        If Output13.IsOpen Then
             Output13.Close()
         End If
-        If Output14.Attached Then
+        If Output14.IsOpen Then
             Output14.Close()
         End If
-        If Output15.Attached Then
+        If Output15.IsOpen Then
             Output15.Close()
         End If
     End Sub

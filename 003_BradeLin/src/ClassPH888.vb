@@ -8,7 +8,7 @@ Imports Phidget22
 ''' </summary>
 Public Class ClassPH888
     ''' <summary>
-    ''' The _ct fields count the attached channels of each kind. The _end fields hold the last
+    ''' The _ct fields count the opened channels of each kind. The _end fields hold the last
     ''' channel index derived from those counts.
     ''' </summary>
     Private sw_ct, output_ct, analog_ct, servo_ct As UInt16 'Locals for I/O count up
@@ -192,8 +192,7 @@ Public Class ClassPH888
             AddHandler Analog7.SensorChange, AddressOf VoltageInput_SensorChange
 
 
-            ' The counters are zeroed before StartPlugin because the attach handlers add to them
-            ' while the channels open.
+            ' The counters are zeroed before StartPlugin, which adds to them as each channel opens.
             sw_ct = 0
             output_ct = 0
             analog_ct = 0
@@ -231,11 +230,16 @@ Public Class ClassPH888
                         servo_end = servo_ct - 1
                     End If
 
-                    ' The counts passed here come from the attach handlers, not from the devices
-                    ' counter in StartPlugin. They hold only the channels whose attach events ran
-                    ' while StartPlugin was opening them. Switches are passed as 1 through sw_ct,
-                    ' while the other groups are passed as 0 through their end index.
-                    UniqueID_Holder = Declarations.IO_Initialize_STDCALL(DeviceName, "PH888", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 1, sw_ct, 0, output_end, 0, analog_end, 0, servo_end)
+                    If sw_ct = 0 Then
+                        sw_end = 0
+                    Else
+                        sw_end = sw_ct - 1
+                    End If
+
+                    ' The counts passed here are the channels of each kind that StartPlugin opened.
+                    ' Every group is passed as 0 through its end index, the channel numbers that
+                    ' the events report.
+                    UniqueID_Holder = Declarations.IO_Initialize_STDCALL(DeviceName, "PH888", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 0, sw_end, 0, output_end, 0, analog_end, 0, servo_end)
 
                     Logger.Log("PhidgetsIO device: " & DeviceName & " init successful!", True)
                     Declarations.IO_Log_STDCALL(0, "PhidgetsIO INIT SUCCESSFUL")
@@ -282,6 +286,7 @@ Public Class ClassPH888
                 ' up to about 12 seconds inside the constructor.
                 Input0.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 ' Error code 3 is logged as "not found" without the lineNo marker. Any other code
                 ' logs the marker together with the library's message.
@@ -300,6 +305,7 @@ Public Class ClassPH888
                 Input1.IsRemote = ThisIsRemote
                 Input1.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -316,6 +322,7 @@ Public Class ClassPH888
                 Input2.IsRemote = ThisIsRemote
                 Input2.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -332,6 +339,7 @@ Public Class ClassPH888
                 Input3.IsRemote = ThisIsRemote
                 Input3.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -348,6 +356,7 @@ Public Class ClassPH888
                 Input4.IsRemote = ThisIsRemote
                 Input4.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -364,6 +373,7 @@ Public Class ClassPH888
                 Input5.IsRemote = ThisIsRemote
                 Input5.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -380,6 +390,7 @@ Public Class ClassPH888
                 Input6.IsRemote = ThisIsRemote
                 Input6.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -396,6 +407,7 @@ Public Class ClassPH888
                 Input7.IsRemote = ThisIsRemote
                 Input7.Open(500)
                 devices += 1
+                sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -417,6 +429,7 @@ Public Class ClassPH888
                 Output0.IsRemote = ThisIsRemote
                 Output0.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -433,6 +446,7 @@ Public Class ClassPH888
                 Output1.IsRemote = ThisIsRemote
                 Output1.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -449,6 +463,7 @@ Public Class ClassPH888
                 Output2.IsRemote = ThisIsRemote
                 Output2.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -465,6 +480,7 @@ Public Class ClassPH888
                 Output3.IsRemote = ThisIsRemote
                 Output3.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -481,6 +497,7 @@ Public Class ClassPH888
                 Output4.IsRemote = ThisIsRemote
                 Output4.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -497,6 +514,7 @@ Public Class ClassPH888
                 Output5.IsRemote = ThisIsRemote
                 Output5.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -513,6 +531,7 @@ Public Class ClassPH888
                 Output6.IsRemote = ThisIsRemote
                 Output6.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -529,6 +548,7 @@ Public Class ClassPH888
                 Output7.IsRemote = ThisIsRemote
                 Output7.Open(500)
                 devices += 1
+                output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -548,6 +568,7 @@ Public Class ClassPH888
                 Analog0.IsRemote = ThisIsRemote
                 Analog0.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -565,6 +586,7 @@ Public Class ClassPH888
                 Analog1.IsRemote = ThisIsRemote
                 Analog1.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -581,6 +603,7 @@ Public Class ClassPH888
                 Analog2.IsRemote = ThisIsRemote
                 Analog2.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -597,6 +620,7 @@ Public Class ClassPH888
                 Analog3.IsRemote = ThisIsRemote
                 Analog3.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -613,6 +637,7 @@ Public Class ClassPH888
                 Analog4.IsRemote = ThisIsRemote
                 Analog4.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -629,6 +654,7 @@ Public Class ClassPH888
                 Analog5.IsRemote = ThisIsRemote
                 Analog5.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -645,6 +671,7 @@ Public Class ClassPH888
                 Analog6.IsRemote = ThisIsRemote
                 Analog6.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -661,6 +688,7 @@ Public Class ClassPH888
                 Analog7.IsRemote = ThisIsRemote
                 Analog7.Open(500)
                 devices += 1
+                analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = 3 Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
@@ -702,9 +730,6 @@ Public Class ClassPH888
         Try
             attached = CType(sender, DigitalInput)
             Logger.Log(CurDevice & "  DigitalInput Attached! Device ID: " & attached.DeviceID.ToString, True)
-            ' This runs once for each input that attaches, so sw_ct reaches 8 for a board with
-            ' every input present.
-            sw_ct += Convert.ToUInt16(1)
             ' A serial number of -1 asks the library for any board. The first channel to attach
             ' records its board's serial here. Channels whose serial number is assigned after that
             ' ask for that same board.
@@ -745,7 +770,6 @@ Public Class ClassPH888
         Try
             attached = CType(sender, DigitalOutput)
             Logger.Log(CurDevice & "   Digital Output Attached Device ID: " & attached.DeviceID.ToString, True)
-            output_ct += Convert.ToUInt16(1)
             If This_PH888_SerialNum = -1 Then
                 This_PH888_SerialNum = attached.DeviceSerialNumber
             End If
@@ -767,7 +791,6 @@ Public Class ClassPH888
         Dim attached As VoltageRatioInput
         Try
             attached = CType(sender, VoltageRatioInput)
-            analog_ct += Convert.ToUInt16(1)
             If This_PH888_SerialNum = -1 Then
                 This_PH888_SerialNum = attached.DeviceSerialNumber
             End If
@@ -962,81 +985,81 @@ Public Class ClassPH888
     End Property
 
     ''' <summary>
-    ''' Only channels that are attached at the time of the call are closed here.
+    ''' Every channel that is open is closed here, also one whose board has since detached.
     ''' </summary>
     Public Sub CloseDevices()
-        If Input0.Attached Then
+        If Input0.IsOpen Then
             Input0.Close()
         End If
-        If Input1.Attached Then
+        If Input1.IsOpen Then
             Input1.Close()
         End If
-        If Input2.Attached Then
+        If Input2.IsOpen Then
             Input2.Close()
         End If
-        If Input3.Attached Then
+        If Input3.IsOpen Then
             Input3.Close()
         End If
-        If Input4.Attached Then
+        If Input4.IsOpen Then
             Input4.Close()
         End If
-        If Input5.Attached Then
+        If Input5.IsOpen Then
             Input5.Close()
         End If
-        If Input6.Attached Then
+        If Input6.IsOpen Then
             Input6.Close()
         End If
-        If Input7.Attached Then
+        If Input7.IsOpen Then
             Input7.Close()
         End If
 
-        If Output0.Attached Then
+        If Output0.IsOpen Then
             Output0.Close()
         End If
-        If Output1.Attached Then
+        If Output1.IsOpen Then
             Output1.Close()
         End If
-        If Output2.Attached Then
+        If Output2.IsOpen Then
             Output2.Close()
         End If
-        If Output3.Attached Then
+        If Output3.IsOpen Then
             Output3.Close()
         End If
-        If Output4.Attached Then
+        If Output4.IsOpen Then
             Output4.Close()
         End If
-        If Output5.Attached Then
+        If Output5.IsOpen Then
             Output5.Close()
         End If
-        If Output6.Attached Then
+        If Output6.IsOpen Then
             Output6.Close()
         End If
-        If Output7.Attached Then
+        If Output7.IsOpen Then
             Output7.Close()
         End If
 
-        If Analog0.Attached Then
+        If Analog0.IsOpen Then
             Analog0.Close()
         End If
-        If Analog1.Attached Then
+        If Analog1.IsOpen Then
             Analog1.Close()
         End If
-        If Analog2.Attached Then
+        If Analog2.IsOpen Then
             Analog2.Close()
         End If
-        If Analog3.Attached Then
+        If Analog3.IsOpen Then
             Analog3.Close()
         End If
-        If Analog4.Attached Then
+        If Analog4.IsOpen Then
             Analog4.Close()
         End If
-        If Analog5.Attached Then
+        If Analog5.IsOpen Then
             Analog5.Close()
         End If
-        If Analog6.Attached Then
+        If Analog6.IsOpen Then
             Analog6.Close()
         End If
-        If Analog7.Attached Then
+        If Analog7.IsOpen Then
             Analog7.Close()
         End If
 

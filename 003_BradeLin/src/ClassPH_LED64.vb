@@ -50,12 +50,11 @@ Public Class ClassPH_LED64
       Logger.Log("Attempting to initialize plugin device: " & DeviceName & "...", True)
       Logger.Log("", True)
 
-      ' output_ct is raised by the attach handler, not by StartPlugin, so the count registered
-      ' below covers only channels that attached before this point. Channels that attach later are
-      ' not registered.
+      ' output_ct is raised by StartPlugin for each channel that opened, so the count registered
+      ' below covers every channel that opened.
       If StartPlugin() Then 'if plugin starts successfully with no errors
         Try
-          ' This guard keeps the unsigned end index from going below zero. With 64 attached
+          ' This guard keeps the unsigned end index from going below zero. With 64 opened
           ' channels the end index is 63.
           If output_ct = 0 Then
             output_end = 0
@@ -97,12 +96,11 @@ Public Class ClassPH_LED64
       Logger.Log(" ", True)
       Logger.Log("Attempting to open " & CurDevice & " DigitalOutputs...", True)
 
-      Try
-        lineNo = 24 'standard line for adding serialnumber
-        ' Open waits up to 500 ms for each channel to attach. The first exception leaves the loop,
-        ' so channels after a failing one are never opened and deviceCt counts only those opened
-        ' before it.
-        For i As Integer = 0 To 63
+      ' Open waits up to 500 ms for each channel to attach. Each channel has its own Try, so a
+      ' failing one is logged and the channels after it are still opened.
+      For i As Integer = 0 To 63
+        Try
+          lineNo = 24 'standard line for adding serialnumber
           sel = "Output" & i.ToString
           ' When the serial number started as -1 and the first channel's attach event has already
           ' stored the board's serial, the remaining channels are bound to that same board.
@@ -111,22 +109,22 @@ Public Class ClassPH_LED64
           LED_Outputs(i).IsRemote = ThisIsRemote
           LED_Outputs(i).Open(500)
           deviceCt += 1
-        Next
-
-      Catch ex As PhidgetException
-        If ex.ErrorCode = ErrorCode.Timeout Then
-          Logger.Log("Error opening " & sel & " device not found", True)
-        Else
-          Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
-        End If
-      End Try
+          output_ct += Convert.ToUInt16(1)
+        Catch ex As PhidgetException
+          If ex.ErrorCode = ErrorCode.Timeout Then
+            Logger.Log("Error opening " & sel & " device not found", True)
+          Else
+            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+          End If
+        End Try
+      Next
 
       Logger.Log(" ", True)
 
       lineNo = 38
       Logger.Log("Number of devices attached on  " & CurDevice & ": " & deviceCt.ToString, True)
       lineNo = 39
-      ' This succeeds when at least one channel opened, even if the loop stopped part way.
+      ' This succeeds when at least one channel opened, even if others failed.
       If deviceCt > 0 Then
         lineNo = 40
         StartPlugin = True
@@ -155,7 +153,6 @@ Public Class ClassPH_LED64
     Try
       Dim AttachOut = DirectCast(sender, DigitalOutput)
       Logger.Log(CurDevice & "   Digital Output Attached Device ID: " & AttachOut.DeviceID.ToString, True)
-      output_ct += Convert.ToUInt16(1)
       ' Only the first attached channel sets the serial number; later ones leave it unchanged.
       If This_PH_LED64_SerialNum = -1 Then
         This_PH_LED64_SerialNum = AttachOut.DeviceSerialNumber
@@ -194,8 +191,8 @@ Public Class ClassPH_LED64
 
   Public Sub CloseDevices()
     For i As Integer = 0 To 63
-      ' Channels that never attached are not closed here.
-      If LED_Outputs(i).Attached Then LED_Outputs(i).Close()
+      ' Channels that never opened are not closed here.
+      If LED_Outputs(i).IsOpen Then LED_Outputs(i).Close()
     Next
   End Sub
 

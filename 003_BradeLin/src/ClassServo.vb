@@ -65,8 +65,8 @@ Public Class ClassServo
                     Else
                         analog_end = analog_ct - 1
                     End If
-                    ' servo_ct is raised only by the attach handler, so if that has not run yet
-                    ' the range registered is 0 to 0.
+                    ' servo_ct is raised only when StartPlugin opened the servo, so otherwise the
+                    ' range registered is 0 to 0.
                     If servo_ct = 0 Then
                         servo_end = 0
                     Else
@@ -108,6 +108,7 @@ Public Class ClassServo
                 Servo.Open(500)
                 ' Reached only when Open returned without throwing.
                 devNum = devNum + 1
+                servo_ct += 1
 
             Catch ex As Phidget22.PhidgetException
                 If ex.ErrorCode = ErrorCode.Timeout Then
@@ -143,7 +144,6 @@ Public Class ClassServo
     Private Sub RCServo_Attach(sender As Object, e As AttachEventArgs)
         Try
             Dim attached = CType(sender, RCServo)
-            servo_ct += 1
             Logger.Log("Phidget Servo Attached! Device ID: " & attached.DeviceID.ToString() & " Serial number: " & attached.DeviceSerialNumber.ToString, True)
             ' -1 means any serial number, so the first board that attaches fixes this instance to
             ' its serial.
@@ -213,7 +213,7 @@ Public Class ClassServo
         End Try
     End Sub
     Public Sub CloseDevices()
-        If Servo.Attached Then
+        If Servo.IsOpen Then
             Servo.Close()
         End If
     End Sub

@@ -51,9 +51,8 @@ Public Class ClassServo8Advanced
       Logger.Log("Attempting to initialize plugin device: " & DeviceName & "...", True)
       Logger.Log("", True)
 
-      ' servo_ct is raised by the attach handler, so the registered count covers only servos
-      ' attached before this point. output_ct and analog_ct are never raised in this class, so
-      ' they register as 0 with end index 0.
+      ' servo_ct is raised by StartPlugin for each servo that opened. output_ct and analog_ct are
+      ' never raised in this class, so they register as 0 with end index 0.
       If StartPlugin() Then 'if plugin starts successfully with no errors
         Try
           If output_ct = 0 Then
@@ -66,7 +65,7 @@ Public Class ClassServo8Advanced
           Else
             analog_end = analog_ct - 1
           End If
-          ' These guards keep the unsigned end indexes from going below zero. With eight attached
+          ' These guards keep the unsigned end indexes from going below zero. With eight opened
           ' servos the servo end index is 7.
           If servo_ct = 0 Then
             servo_end = 0
@@ -105,11 +104,11 @@ Public Class ClassServo8Advanced
       Logger.Log(" ", True)
       Logger.Log("Attempting to open " & CurDevice & " Servos...", True)
 
-      Try
-        lineNo = 16 'standard line for adding serialnumber
-        ' Open waits up to 500 ms for each channel. The first exception leaves the loop, so servos
-        ' after a failing one are never opened and deviceCt counts only those opened before it.
-        For i As Integer = 0 To 7
+      ' Open waits up to 500 ms for each channel. Each channel has its own Try, so a failing one is
+      ' logged and the servos after it are still opened.
+      For i As Integer = 0 To 7
+        Try
+          lineNo = 16 'standard line for adding serialnumber
           sel = "RCServo" & i.ToString
           ' When the serial number started as -1 and the first servo's attach event has already
           ' stored the controller's serial, the remaining servos are bound to that same
@@ -119,21 +118,22 @@ Public Class ClassServo8Advanced
           Servo(i).IsRemote = ThisIsRemote
           Servo(i).Open(500)
           deviceCt += 1
-        Next
-      Catch ex As PhidgetException
-        If ex.ErrorCode = ErrorCode.Timeout Then
-          Logger.Log("Error opening " & sel & " device not found", True)
-        Else
-          Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
-        End If
-      End Try
+          servo_ct += Convert.ToUInt16(1)
+        Catch ex As PhidgetException
+          If ex.ErrorCode = ErrorCode.Timeout Then
+            Logger.Log("Error opening " & sel & " device not found", True)
+          Else
+            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+          End If
+        End Try
+      Next
 
       Logger.Log(" ", True)
 
       lineNo = 38
       Logger.Log("Number of devices attached on  " & CurDevice & ": " & deviceCt.ToString, True)
       lineNo = 39
-      ' This succeeds when at least one servo opened, even if the loop stopped part way.
+      ' This succeeds when at least one servo opened, even if others failed.
       If deviceCt > 0 Then
         lineNo = 40
         StartPlugin = True
@@ -159,7 +159,6 @@ Public Class ClassServo8Advanced
   Private Sub RCServo_Attach(ByVal sender As Object, ByVal e As Phidget22.Events.AttachEventArgs)
     Try
       Dim AttachServo = DirectCast(sender, RCServo)
-      servo_ct += Convert.ToUInt16(1)
       Logger.Log("Phidget Servo Attached! Device ID: " & AttachServo.DeviceID.ToString & " Serial number: " & AttachServo.DeviceSerialNumber.ToString, True)
       ' Only the first attached servo sets the serial number; later ones leave it unchanged.
       If This_PHServo_SerialNum = -1 Then
@@ -245,8 +244,8 @@ Public Class ClassServo8Advanced
 
   Public Sub CloseDevices()
     For i As Integer = 0 To 7
-      ' Servos that never attached are not closed here.
-      If Servo(i).Attached Then Servo(i).Close()
+      ' Servos that never opened are not closed here.
+      If Servo(i).IsOpen Then Servo(i).Close()
     Next
   End Sub
 

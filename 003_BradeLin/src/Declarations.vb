@@ -97,13 +97,14 @@ Module Declarations
     End Function
 
     ''' <summary>
-    ''' nSize is the size of lpReturnedString in characters, not bytes.
+    ''' nSize is the size of lpReturnedString in characters, not bytes; the value is written into
+    ''' that buffer.
     ''' </summary>
     <DllImport("kernel32", EntryPoint:="GetPrivateProfileStringW", ExactSpelling:=True, CharSet:=CharSet.Auto, SetLastError:=True)>
     Public Function GetPrivateProfileString(ByVal lpApplicationName As String,
         ByVal lpKeyName As String,
         ByVal lpDefault As String,
-        ByVal lpReturnedString As String,
+        ByVal lpReturnedString As System.Text.StringBuilder,
         ByVal nSize As Integer,
         ByVal lpFileName As String) As Integer
     End Function

@@ -184,7 +184,7 @@ Module Utility
             If Mid(num, 2, 2) = "&H" Then
                 rtnVal = -CInt(Mid(num, 2))
             Else
-                rtnVal = -CInt("&H" & num)
+                rtnVal = -CInt("&H" & Mid(num, 2))
             End If
         Else
             If Left(num, 2) = "&H" Then

@@ -89,6 +89,8 @@ PN_1012 6000", cfg.Replace("Enable_Detection_Next_Run=0", "Enable_Detection_Next
         Assert.Equal(90.0, servo.TargetPosition)
         Assert.Equal(100.0, servo.Acceleration)
         Assert.Equal(-1S, ClassMain.SYSBoardController_Servo_Output(HostId(5000), 0, 90, 100))
+        ' Servo 9 of an eight-servo board throws.
+        Assert.Equal(0S, ClassMain.SYSBoardController_Servo_Output(HostId(9100), 9, 90, 100))
     End Sub
 
     <Fact>
@@ -110,12 +112,15 @@ PN_1012 6000", cfg.Replace("Enable_Detection_Next_Run=0", "Enable_Detection_Next
     <Fact>
     Public Sub InputAndAnalogueChanges_ReachTheHostWithTheBoardsOwnId()
         Start()
-        Panel.Flip(5000, 1, True)
+        Panel.Flip(5000, 0, True)
         Panel.Flip(6000, 7, True)
         Panel.Flip(6000, 7, False)
         Panel.Move(5000, 2, 0.5)
         Dim host = Rig.Host()
-        Assert.Contains("switch id=" & HostId(5000) & " switch=1 state=1", host)
+        ' The switches are registered with the numbers that their changes report.
+        Assert.Matches("desc=5000 .* switch=0-7 ", host)
+        Assert.Matches("desc=6000 .* switch=0-15 ", host)
+        Assert.Contains("switch id=" & HostId(5000) & " switch=0 state=1", host)
         Assert.Contains("switch id=" & HostId(6000) & " switch=7 state=1", host)
         Assert.Contains("switch id=" & HostId(6000) & " switch=7 state=0", host)
         Assert.Contains("analogue id=" & HostId(5000) & " axis=2 value=8192", host)

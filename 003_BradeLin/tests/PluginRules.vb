@@ -27,6 +27,17 @@ Enable_Detection_Next_Run=0
     End Sub
 
     <Fact>
+    Public Sub DetectionOff_MakesTheCardsOfACfgThatListsOnly004Cards()
+        Start("", "[SETTINGS]
+Enable_Detection_Next_Run=0
+[0/0/4_SERIAL_NUMBERS]
+1=7000
+")
+        Assert.Contains("Attempting to initialize plugin device: PH004_1", Log())
+        Assert.DoesNotContain("No PhidgetsIO cards found", Log())
+    End Sub
+
+    <Fact>
     Public Sub Logging_IsOnOrOffAsTheCfgSays()
         Start(cfgText:=Cfg.Replace("LOGGING_ON_THIS_RUN=0", "LOGGING_ON_THIS_RUN=1"))
         ' Servo 9 of an eight-servo board fails, which is logged only while logging is on.

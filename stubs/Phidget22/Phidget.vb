@@ -13,6 +13,7 @@ Public Class Phidget
 
     Private m_board As Board
     Private m_attached As Boolean
+    Private m_open As Boolean
     Private m_serial As Integer = -1
     Private m_remote As Boolean
     Private m_hubPortDevice As Boolean
@@ -49,6 +50,15 @@ Public Class Phidget
     Public ReadOnly Property Attached As Boolean
         Get
             Return m_attached
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Open was called and Close not yet, whether or not the board is still plugged in.
+    ''' </summary>
+    Public ReadOnly Property IsOpen As Boolean
+        Get
+            Return m_open
         End Get
     End Property
 
@@ -130,6 +140,7 @@ Public Class Phidget
                (Net.Discovering OrElse Not candidate.Remote) AndAlso Channel < candidate.Count(Me.GetType()) AndAlso
                Not candidate.Owners.ContainsKey(key) Then
                 candidate.Owners(key) = Me
+                m_open = True
                 Bind(candidate)
                 RaiseEvent Attach(Me, New Events.AttachEventArgs)
                 OnAttached()
@@ -146,9 +157,10 @@ Public Class Phidget
     End Sub
 
     Public Sub Close()
-        If m_attached Then
+        If m_open Then
+            m_open = False
             m_board.Owners.Remove(ChannelClassName & Channel)
-            Lose()
+            If m_attached Then Lose()
         End If
     End Sub
 
