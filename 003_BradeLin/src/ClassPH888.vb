@@ -288,9 +288,9 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                ' Error code 3 is logged as "not found" without the lineNo marker. Any other code
+                ' A timeout is logged as "not found" without the lineNo marker. Any other code
                 ' logs the marker together with the library's message.
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -307,7 +307,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -324,7 +324,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -341,7 +341,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -358,7 +358,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -375,7 +375,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -392,7 +392,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -409,7 +409,7 @@ Public Class ClassPH888
                 devices += 1
                 sw_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -431,7 +431,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -448,7 +448,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -465,7 +465,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -482,7 +482,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -499,7 +499,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -516,7 +516,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -533,7 +533,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -550,7 +550,7 @@ Public Class ClassPH888
                 devices += 1
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -570,7 +570,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -588,7 +588,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -605,7 +605,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -622,7 +622,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -639,7 +639,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -656,7 +656,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -673,7 +673,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
@@ -690,7 +690,7 @@ Public Class ClassPH888
                 devices += 1
                 analog_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
-                If ex.ErrorCode = 3 Then
+                If ex.ErrorCode = ErrorCode.Timeout Then
                     Logger.Log("Error opening " & AttemptCh & " device not found", True)
                 Else
                     Logger.Log("Error opening device at line: " & Declarations.lineNo.ToString & " " & AttemptCh & ": " & ex.Message, True)
