@@ -349,7 +349,7 @@ Public Class ClassMain
 
         Catch ex As Exception
             Logger.Log("PhidgetsIO Initialization ERROR at number " & ErrorLocation.ToString & ": " & ex.Message, True)
-            Call Declarations.IO_Log_STDCALL(2, "PhidgetsIO INIT: SEE LOG")
+            Call Declarations.IO_Log_STDCALL(IO_LOG_LEVEL.MSG_ERROR, "PhidgetsIO INIT: SEE LOG")
         End Try
 
     End Sub
@@ -781,7 +781,7 @@ Public Class ClassMain
 
         Catch ex As Exception
             Logger.Log("PhidgetsIO DeviceDiscovery ERROR: " & ex.Message, True)
-            Call Declarations.IO_Log_STDCALL(2, "PH_IO DevDisc: SEE LOG")
+            Call Declarations.IO_Log_STDCALL(IO_LOG_LEVEL.MSG_ERROR, "PH_IO DevDisc: SEE LOG")
         End Try
 
     End Sub

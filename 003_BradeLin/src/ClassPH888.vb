@@ -242,7 +242,7 @@ Public Class ClassPH888
                     UniqueID_Holder = Declarations.IO_Initialize_STDCALL(DeviceName, "PH888", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 0, sw_end, 0, output_end, 0, analog_end, 0, servo_end)
 
                     Logger.Log("PhidgetsIO device: " & DeviceName & " init successful!", True)
-                    Declarations.IO_Log_STDCALL(0, "PhidgetsIO INIT SUCCESSFUL")
+                    Declarations.IO_Log_STDCALL(IO_LOG_LEVEL.MSG_INFO, "PhidgetsIO INIT SUCCESSFUL")
 
                     ' This runs only after the host registration call returns without an
                     ' exception. Until it sets SensorType, no SensorChange events are raised, so
@@ -253,11 +253,11 @@ Public Class ClassPH888
                 End Try
             Else
                 Logger.Log("PhidgetsIO failed to load any devices.", True)
-                Declarations.IO_Log_STDCALL(1, "PhidgetsIO LOAD: NO DEVICES")
+                Declarations.IO_Log_STDCALL(IO_LOG_LEVEL.MSG_WARNING, "PhidgetsIO LOAD: NO DEVICES")
             End If
         Catch ex As Exception
             Logger.Log("PhidgetsIO ERROR: " & ex.Message, True)
-            Declarations.IO_Log_STDCALL(2, "PhidgetsIO INIT: SEE LOG")
+            Declarations.IO_Log_STDCALL(IO_LOG_LEVEL.MSG_ERROR, "PhidgetsIO INIT: SEE LOG")
         End Try
 
     End Sub

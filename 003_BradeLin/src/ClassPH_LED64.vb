@@ -70,7 +70,7 @@ Public Class ClassPH_LED64
           ' caller passed in.
           UniqueID_Holder = IO_Initialize_STDCALL(DeviceName, "PH_LED64", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 0, sw_ct, 0, output_end, 0, analog_end, 0, servo_end)
           Logger.Log("PhidgetsIO device: " & DeviceName & " init successful!", True)
-          IO_Log_STDCALL(0, "PhidgetsIO INIT SUCCESSFUL")
+          IO_Log_STDCALL(IO_LOG_LEVEL.MSG_INFO, "PhidgetsIO INIT SUCCESSFUL")
           SetDeviceParams()
 
         Catch ex As Exception
@@ -79,11 +79,11 @@ Public Class ClassPH_LED64
 
       Else
         Logger.Log("PhidgetsIO failed to load any devices.", True)
-        IO_Log_STDCALL(1, "PhidgetsIO LOAD: NO DEVICES")
+        IO_Log_STDCALL(IO_LOG_LEVEL.MSG_WARNING, "PhidgetsIO LOAD: NO DEVICES")
       End If
     Catch ex As Exception
       Logger.Log("PhidgetsIO ERROR: " & ex.Message, True)
-      IO_Log_STDCALL(2, "PhidgetsIO INIT: SEE LOG")
+      IO_Log_STDCALL(IO_LOG_LEVEL.MSG_ERROR, "PhidgetsIO INIT: SEE LOG")
     End Try
   End Sub
 

@@ -76,7 +76,7 @@ Public Class ClassServo8Advanced
           ' caller passed in.
           UniqueID_Holder = IO_Initialize_STDCALL(DeviceName, "PHServo", DeviceSerNum, sw_ct, output_ct, analog_ct, servo_ct, 0, 1, sw_ct, 0, output_end, 0, analog_end, 0, servo_end)
           Logger.Log("PhidgetsIO device: " & DeviceName & " init successful!", True)
-          IO_Log_STDCALL(0, "PhidgetsIO INIT SUCCESSFUL")
+          IO_Log_STDCALL(IO_LOG_LEVEL.MSG_INFO, "PhidgetsIO INIT SUCCESSFUL")
           ' This runs after registration, so only servos attached by now are configured and
           ' engaged.
           SetDeviceParams()
@@ -87,11 +87,11 @@ Public Class ClassServo8Advanced
 
       Else
         Logger.Log("PhidgetsIO failed to load any servo devices.", True)
-        IO_Log_STDCALL(1, "PhidgetsIO LOAD: NO SERVO DEVICES")
+        IO_Log_STDCALL(IO_LOG_LEVEL.MSG_WARNING, "PhidgetsIO LOAD: NO SERVO DEVICES")
       End If
     Catch ex As Exception
       Logger.Log("PhidgetsIO ERROR: " & ex.Message, True)
-      IO_Log_STDCALL(2, "PhidgetsIO INIT: SEE LOG")
+      IO_Log_STDCALL(IO_LOG_LEVEL.MSG_ERROR, "PhidgetsIO INIT: SEE LOG")
     End Try
   End Sub
 

@@ -50,7 +50,8 @@ Module Declarations
     End Function
 
     ''' <summary>
-    ''' ClassPH004 passes level 0 on success, 1 when no channel opened and 2 after an exception.
+    ''' ClassPH004 passes IO_LOG_LEVEL.MSG_INFO on success, MSG_WARNING when no channel opened and
+    ''' MSG_ERROR after an exception.
     ''' </summary>
     <DllImport("SYSBoard_Plugin.dll", CharSet:=CharSet.Unicode, setlasterror:=True)>
     Public Sub IO_Log_STDCALL(IO_level As Integer, <MarshalAs(UnmanagedType.LPStr)> IO_msg As String)
