@@ -144,7 +144,7 @@ Public Class ClassPH004
     ''' about 2 seconds.
     ''' </summary>
     Private Function StartPlugin() As Boolean
-        Dim tmpString As String = "START"
+        Dim ComponentName As String = "START"
         Dim devCount As Integer = 0
         Try
             StartPlugin = False
@@ -154,7 +154,7 @@ Public Class ClassPH004
             Try
                 ' Marker echoed in the error log to show which step failed.
                 lineNo = 24
-                tmpString = "Output0"
+                ComponentName = "Output0"
                 Output0.DeviceSerialNumber = This_PH004_SerialNum
                 Output0.Channel = 0
                 Output0.IsRemote = ThisIsRemote
@@ -166,15 +166,15 @@ Public Class ClassPH004
                 ' Timeout means no matching channel attached within 500 ms, and it is logged as
                 ' not found.
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
-                    Logger.Log("Error opening " & tmpString & " device not found", True)
+                    Logger.Log("Error opening " & ComponentName & " device not found", True)
                 Else
-                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & tmpString & ": " + ex.Message, True)
+                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " + ex.Message, True)
                 End If
             End Try
 
             Try
                 lineNo = 25
-                tmpString = "Output1"
+                ComponentName = "Output1"
                 Output1.DeviceSerialNumber = This_PH004_SerialNum
                 Output1.Channel = 1
                 Output1.IsRemote = ThisIsRemote
@@ -183,15 +183,15 @@ Public Class ClassPH004
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
-                    Logger.Log("Error opening " & tmpString & " device not found", True)
+                    Logger.Log("Error opening " & ComponentName & " device not found", True)
                 Else
-                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & tmpString & ": " + ex.Message, True)
+                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " + ex.Message, True)
                 End If
             End Try
 
             Try
                 lineNo = 26
-                tmpString = "Output2"
+                ComponentName = "Output2"
                 Output2.DeviceSerialNumber = This_PH004_SerialNum
                 Output2.Channel = 2
                 Output2.IsRemote = ThisIsRemote
@@ -200,15 +200,15 @@ Public Class ClassPH004
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
-                    Logger.Log("Error opening " & tmpString & " device not found", True)
+                    Logger.Log("Error opening " & ComponentName & " device not found", True)
                 Else
-                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & tmpString & ": " + ex.Message, True)
+                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " + ex.Message, True)
                 End If
             End Try
 
             Try
                 lineNo = 27
-                tmpString = "Output3"
+                ComponentName = "Output3"
                 Output3.DeviceSerialNumber = This_PH004_SerialNum
                 Output3.Channel = 3
                 Output3.IsRemote = ThisIsRemote
@@ -217,9 +217,9 @@ Public Class ClassPH004
                 output_ct += Convert.ToUInt16(1)
             Catch ex As PhidgetException
                 If ex.ErrorCode = Phidget22.ErrorCode.Timeout Then
-                    Logger.Log("Error opening " & tmpString & " device not found", True)
+                    Logger.Log("Error opening " & ComponentName & " device not found", True)
                 Else
-                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & tmpString & ": " + ex.Message, True)
+                    Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " + ex.Message, True)
                 End If
             End Try
 
@@ -243,7 +243,7 @@ Public Class ClassPH004
         Catch ex As PhidgetException
 
             StartPlugin = False
-            Logger.Log(CurDevice + " error opening device at line: " & lineNo.ToString & " " & tmpString & ": " + ex.Message, True)
+            Logger.Log(CurDevice + " error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " + ex.Message, True)
             lineNo = 43
         Catch ex As Exception
             StartPlugin = False

@@ -88,7 +88,7 @@ Public Class ClassPH_LED64
   End Sub
 
   Private Function StartPlugin() As Boolean
-    Dim sel As String = "START"
+    Dim ComponentName As String = "START"
     Dim deviceCt As Integer = 0
     Try
       StartPlugin = False
@@ -101,7 +101,7 @@ Public Class ClassPH_LED64
       For i As Integer = 0 To 63
         Try
           lineNo = 24 'standard line for adding serialnumber
-          sel = "Output" & i.ToString
+          ComponentName = "Output" & i.ToString
           ' When the serial number started as -1 and the first channel's attach event has already
           ' stored the board's serial, the remaining channels are bound to that same board.
           LED_Outputs(i).DeviceSerialNumber = This_PH_LED64_SerialNum
@@ -112,9 +112,9 @@ Public Class ClassPH_LED64
           output_ct += Convert.ToUInt16(1)
         Catch ex As PhidgetException
           If ex.ErrorCode = ErrorCode.Timeout Then
-            Logger.Log("Error opening " & sel & " device not found", True)
+            Logger.Log("Error opening " & ComponentName & " device not found", True)
           Else
-            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " & ex.Message, True)
           End If
         End Try
       Next
@@ -135,7 +135,7 @@ Public Class ClassPH_LED64
       lineNo = 42
     Catch ex As PhidgetException
       StartPlugin = False
-      Logger.Log(CurDevice & " error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+      Logger.Log(CurDevice & " error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " & ex.Message, True)
       lineNo = 43
     Catch ex As Exception
       StartPlugin = False

@@ -96,7 +96,7 @@ Public Class ClassServo8Advanced
   End Sub
 
   Private Function StartPlugin() As Boolean
-    Dim sel As String = "START"
+    Dim ComponentName As String = "START"
     Dim deviceCt As Integer = 0
     Try
       StartPlugin = False
@@ -109,7 +109,7 @@ Public Class ClassServo8Advanced
       For i As Integer = 0 To 7
         Try
           lineNo = 16 'standard line for adding serialnumber
-          sel = "RCServo" & i.ToString
+          ComponentName = "RCServo" & i.ToString
           ' When the serial number started as -1 and the first servo's attach event has already
           ' stored the controller's serial, the remaining servos are bound to that same
           ' controller.
@@ -121,9 +121,9 @@ Public Class ClassServo8Advanced
           servo_ct += Convert.ToUInt16(1)
         Catch ex As PhidgetException
           If ex.ErrorCode = ErrorCode.Timeout Then
-            Logger.Log("Error opening " & sel & " device not found", True)
+            Logger.Log("Error opening " & ComponentName & " device not found", True)
           Else
-            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+            Logger.Log("Error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " & ex.Message, True)
           End If
         End Try
       Next
@@ -144,7 +144,7 @@ Public Class ClassServo8Advanced
       lineNo = 42
     Catch ex As PhidgetException
       StartPlugin = False
-      Logger.Log(CurDevice & " error opening device at line: " & lineNo.ToString & " " & sel & ": " & ex.Message, True)
+      Logger.Log(CurDevice & " error opening device at line: " & lineNo.ToString & " " & ComponentName & ": " & ex.Message, True)
       lineNo = 43
     Catch ex As Exception
       StartPlugin = False
