@@ -888,7 +888,7 @@ Public Class ClassMain
                 If IO_unique_id = Declarations.plugin_Unique_IDLED64(f) Then
                     ' LED64 cards take the state as a Double, so 0 and 1 pass through as 0.0 and
                     ' 1.0.
-                    PHLED64(f).SetOutputState(IO_Output, Convert.ToDouble(IO_State))
+                    PHLED64(f).SetOutputState(IO_Output, IO_State)
                     SYSBoardController_Output = 1
                     Exit Function
                 End If
@@ -916,8 +916,7 @@ Public Class ClassMain
                     PHServo(f).SetServoAcceleration(IO_Acceleration)
                     PHServo(f).SetServoPosition(IO_Value)
                 Catch ex As Exception
-                    Dim msg As String = ex.Message
-                    Logger.Log("Error setting servo position " & msg)
+                    Logger.Log("Error setting servo position " & ex.Message)
                     Return 0
                 End Try
                 Return 1
@@ -931,8 +930,7 @@ Public Class ClassMain
                     PHServoAdvanced8(g).SetServoAcceleration(IO_Output, IO_Acceleration)
                     PHServoAdvanced8(g).SetServoPosition(IO_Output, IO_Value)
                 Catch ex As Exception
-                    Dim msg As String = ex.Message
-                    Logger.Log("Error setting servo position " & msg)
+                    Logger.Log("Error setting servo position " & ex.Message)
                     Return 0
                 End Try
                 Return 1
