@@ -84,7 +84,7 @@ namespace MineVex {
                 try {
                     // GetAttributes succeeds for directories as well as files, so an existing
                     // folder also counts as OK.
-                    FileAttributes attr = File.GetAttributes(path);
+                    File.GetAttributes(path);
                     isPathOk = true;
                 }
                 catch {

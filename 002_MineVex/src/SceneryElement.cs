@@ -131,14 +131,14 @@ namespace MineVex {
             if (this.parent == PARENT.ADDONXML && !Path.IsPathRooted(rem)) {
                 rem = System.IO.Path.Combine(packageRef.Path, rem);
             }
-            // If Local ends in "\scenery" and that folder holds .bgl files, the last 8 characters
-            // ("\scenery") are removed so the entry points to the parent area. Example:
+            // If Local ends in "\scenery" and that folder holds .bgl files, that ending is removed
+            // so the entry points to the parent area. Example:
             // "C:\X\Scenery" becomes "C:\X". A null Local throws here.
-            String start = System.IO.Path.DirectorySeparatorChar.ToString() + "scenery";
-            if (rem.ToLower().EndsWith(start)) {
+            String sceneryFolder = System.IO.Path.DirectorySeparatorChar.ToString() + "scenery";
+            if (rem.ToLower().EndsWith(sceneryFolder)) {
                 DirectoryInfo dir = new DirectoryInfo(rem);
                 if (dir.GetFiles("*.bgl").Length != 0) {
-                    rem = rem.Substring(0, rem.Length - 8);
+                    rem = rem.Substring(0, rem.Length - sceneryFolder.Length);
                 }
             }
 
